@@ -1,0 +1,8 @@
+namespace com.garreria.ics.schemas.v1 {
+    using System;
+
+
+	[Serializable()]
+	public abstract class EntityBase<T> {
+	}
+}
