@@ -5,6 +5,7 @@ set -u
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
 bash tests/make-cert.sh
+bash stubs/registry/install.sh
 log=$(mktemp)
 if dotnet build Security.sln -v q -nologo > "$log" 2>&1; then
   xvfb-run -a dotnet test Security.sln --no-build --blame-hang-timeout 120s 2>&1 | tee "$log"
