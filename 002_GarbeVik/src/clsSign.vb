@@ -135,6 +135,7 @@ Public Class clsSign
         Try
             ' Any failure to read the private key is reported as the device not being connected.
             rsaCSP = certificate.PrivateKey
+            If rsaCSP Is Nothing Then Throw New CryptographicException()
             boCheckGetCert = True
         Catch
             mdSignPKCS7.myApp.MsgBox("Thiết bị chưa được kết nối với máy tính!", 0, 0)
