@@ -177,11 +177,11 @@ namespace EVTARO.CongKyService
             {
                 if (onlySign)
                 {
-                    isSuccess = GarbeVik.clsSign.Sign(data, Common.Cert, out data);
+                    isSuccess = GarbeVik.clsSign.Sign(data, Common.Cert, ref data);
                 }
                 else
                 {
-                    isSuccess = new GarbeVik.clsSign().SignCongKyPhanTan(data, Common.Cert, out data, boundary);
+                    isSuccess = new GarbeVik.clsSign().SignCongKyPhanTan(data, Common.Cert, ref data, boundary);
                 }
                 if (isSuccess)
                 {
@@ -209,7 +209,7 @@ namespace EVTARO.CongKyService
             string strCert = "";
             try
             {
-                if (new GarbeVik.clsSign().SignV4(data, Common.Cert, out data, ref strCert))
+                if (GarbeVik.clsSign.SignV4(data, Common.Cert, ref data, ref strCert))
                 {
                     kqVELNONEX.Code = "00";
                     kqVELNONEX.XmlContent = data;
