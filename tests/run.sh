@@ -6,6 +6,14 @@ cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
 bash tests/make-cert.sh
 bash stubs/registry/install.sh
+# The SQL Server stand-in (stubs/TdsServer) on a free port, GarbeVik's schema loaded; stopped on exit.
+db=$(mktemp) tds=$(mktemp)
+dotnet build stubs/TdsServer -v q -nologo > "$tds" 2>&1 || cat "$tds"
+dotnet stubs/TdsServer/bin/Debug/net10.0/TdsServer.dll 0 "$db" 002_GarbeVik/src/sql/schema.sql > "$tds" 2>&1 &
+tds_pid=$!
+trap 'kill $tds_pid; rm -f "$db" "$tds"' EXIT
+for _ in $(seq 150); do grep -q "TdsServer on" "$tds" && break; sleep 0.2; done
+export GARBEVIK_SQL_SERVER=$(grep -o "127.0.0.1,[0-9]*" "$tds")
 log=$(mktemp)
 if dotnet build Security.sln -v q -nologo > "$log" 2>&1; then
   xvfb-run -a dotnet test Security.sln --no-build --blame-hang-timeout 120s 2>&1 | tee "$log"
