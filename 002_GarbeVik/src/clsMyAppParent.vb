@@ -985,7 +985,7 @@ Public Class clsMyAppParent
             Dim UNICODE_ALPHA_PRE As String = "áàảãạăắằẳẵặâấầẩẫậéèẻẽẹêếềểễệíìỉĩịóòỏõọôốồổỗộơớờởỡợúùủũụưứừửữựýỳỷỹỵđÁÀẢÃẠĂẮẰẲẴẶÂẤẦẨẪẬÉÈẺẼẸÊẾỀỂỄỆÍÌỈĨỊÓÒỎÕỌÔỐỒỔỖỘƠỚỜỞỠỢÚÙỦŨỤƯỨỪỬỮỰÝỲỶỸỴĐÐ"
             ' Same parallel-by-position rule as the TCVN3 tables: each accented letter maps to the
             ' base letter at the same index.
-            Dim UNICODE_ALPHA_PRE_CHUAN_HOA As String = "aaaaaaaaaaaaaaaaaeeeeeeeeeeeiiiiiooooooooooooooooouuuuuuuuuuuyyyyydAAAAAAAAAAAAAAAAAEEEEEEEEEEEIIIIIOOOOOOOOOOOOOOOOOUUUUUUUUUUYYYYYDD"
+            Dim UNICODE_ALPHA_PRE_CHUAN_HOA As String = "aaaaaaaaaaaaaaaaaeeeeeeeeeeeiiiiiooooooooooooooooouuuuuuuuuuuyyyyydAAAAAAAAAAAAAAAAAEEEEEEEEEEEIIIIIOOOOOOOOOOOOOOOOOUUUUUUUUUUUYYYYYDD"
 
             If strValue = "" Then
                 ConvertFontUnicode2Unsigned = ""
@@ -1387,7 +1387,7 @@ Public Class clsMyAppParent
         Else
             MsgFormat += ":" & "00"
         End If
-        StringToDateTimeYYYYMMDDHHMMSS = DateValue(MsgFormat)
+        StringToDateTimeYYYYMMDDHHMMSS = CDate(MsgFormat)
     End Function
 
     ''' <summary>
@@ -2140,7 +2140,7 @@ Public Class clsMyAppParent
         Dim I, J As Integer
         Try
             Dim strUnicode As String = "áàảãạăắằẳẵặâấầẩẫậéèẻẽẹêếềểễệíìỉĩịóòỏõọôốồổỗộơớờởỡợúùủũụưứừửữựýỳỷỹỵđÁÀẢÃẠĂẮẰẲẴẶÂẤẦẨẪẬÉÈẺẼẸÊẾỀỂỄỆÍÌỈĨỊÓÒỎÕỌÔỐỒỔỖỘƠỚỜỞỠỢÚÙỦŨỤƯỨỪỬỮỰÝỲỶỸỴĐÐ"
-            Dim strUnicode_Chuan_Hoa As String = "aaaaaaaaaaaaaaaaaeeeeeeeeeeeiiiiiooooooooooooooooouuuuuuuuuuuyyyyydAAAAAAAAAAAAAAAAAEEEEEEEEEEEIIIIIOOOOOOOOOOOOOOOOOUUUUUUUUUUYYYYYDD"
+            Dim strUnicode_Chuan_Hoa As String = "aaaaaaaaaaaaaaaaaeeeeeeeeeeeiiiiiooooooooooooooooouuuuuuuuuuuyyyyydAAAAAAAAAAAAAAAAAEEEEEEEEEEEIIIIIOOOOOOOOOOOOOOOOOUUUUUUUUUUUYYYYYDD"
 
             If Data = "" Then
                 FontUnicode2Unsigned = ""
