@@ -16,7 +16,8 @@ for _ in $(seq 150); do grep -q "TdsServer on" "$tds" && break; sleep 0.2; done
 export GARBEVIK_SQL_SERVER=$(grep -o "127.0.0.1,[0-9]*" "$tds")
 log=$(mktemp)
 if dotnet build Security.sln -v q -nologo > "$log" 2>&1; then
-  xvfb-run -a dotnet test Security.sln --no-build --blame-hang-timeout 120s 2>&1 | tee "$log"
+  # -m:1: one test assembly at a time (Mono's key store and the dialogs are not safe in parallel).
+  xvfb-run -a dotnet test Security.sln --no-build -m:1 --blame-hang-timeout 120s 2>&1 | tee "$log"
   rc=${PIPESTATUS[0]}
 else
   cat "$log"; rc=1
