@@ -21,18 +21,6 @@ Public Class DatabaseTests
         Return app
     End Function
 
-    ''' <summary>Runs a call that fails, closes its error dialog as its user would and gives what it showed.</summary>
-    Private Function Failing(Of T)(ByVal act As Func(Of T), ByRef shown As String) As T
-        Dim text As String = Nothing
-        Using WhenOpen(Of frmErrHandle)(Sub(f)
-                                            text = f.txtErrorDescription.Text
-                                            f.cmdDong.PerformClick()
-                                        End Sub)
-            Failing = act()
-        End Using
-        shown = text
-    End Function
-
     <Fact>
     Public Sub ConnectAndQuery()
         Dim app = Connected()

@@ -153,11 +153,7 @@ Public Class HelperTests
         Assert.Equal("", app.XMLData("2024-13-31", MyDataType.DateType))
         Assert.Equal("Hello", app.ConvertBase64StringToString("SGVsbG8="))
         Dim shown As String = Nothing
-        WhenOpen(Of GarbeVik.frmErrHandle)(Sub(f)
-                                               shown = f.txtErrorDescription.Text
-                                               f.cmdDong.PerformClick()
-                                           End Sub)
-        Assert.Equal("", app.ConvertBase64StringToString("not base64!"))
+        Assert.Equal("", Failing(Function() app.ConvertBase64StringToString("not base64!"), shown))
         Assert.StartsWith("ConvertBase64StringToString", shown)
     End Sub
 End Class

@@ -19,4 +19,16 @@ Module UserActions
         tm.Start()
         Return tm
     End Function
+
+    ''' <summary>Runs a call that fails, closes its error dialog as its user would and gives what it showed.</summary>
+    Public Function Failing(Of T)(ByVal act As Func(Of T), ByRef shown As String) As T
+        Dim text As String = Nothing
+        Using WhenOpen(Of GarbeVik.frmErrHandle)(Sub(f)
+                                                     text = f.txtErrorDescription.Text
+                                                     f.cmdDong.PerformClick()
+                                                 End Sub)
+            Failing = act()
+        End Using
+        shown = text
+    End Function
 End Module
