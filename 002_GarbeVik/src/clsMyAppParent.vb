@@ -1217,6 +1217,7 @@ Public Class clsMyAppParent
 
             ' The whole file is rewritten on every call.
             xmlDocFaHai.Save(AppStartupPath & "\" & CONFIG_FILE)
+            RegWriteRegistry = True
 
 
         Catch ex As Exception
@@ -1300,6 +1301,7 @@ Public Class clsMyAppParent
             End Select
 
             Dim regK As RegistryKey = regKH.OpenSubKey(Key)
+            reVal = regK IsNot Nothing
         Catch ex As Exception
             ErrHandle(ex, "RegistryCheck")
         End Try
@@ -1341,7 +1343,7 @@ Public Class clsMyAppParent
         Dim reVal As String = String.Empty
         Try
             ' Nothing, DBNull and "" all return strDefaultValue.
-            If String.IsNullOrEmpty(CType(objValue, String)) Or IsDBNull(objValue) Or objValue = "" Then
+            If IsDBNull(objValue) OrElse String.IsNullOrEmpty(CType(objValue, String)) OrElse objValue = "" Then
                 reVal = strDefaultValue
             Else
                 reVal = objValue.ToString
@@ -1715,7 +1717,7 @@ Public Class clsMyAppParent
 
         If tmp2.IndexOf("TAHOMA") > 0 Then
             glbIsFontUnicode_ToolTip = True
-        ElseIf tmp2.IndexOf("TIME NEW ROMAN") > 0 Then
+        ElseIf tmp2.IndexOf("TIMES NEW ROMAN") > 0 Then
             glbIsFontUnicode_ToolTip = True
         ElseIf tmp2.IndexOf("ARIAL") > 0 Then
             glbIsFontUnicode_ToolTip = True

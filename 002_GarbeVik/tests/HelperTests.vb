@@ -30,7 +30,7 @@ Public Class HelperTests
         Assert.Equal("7", app.readNodeFileConfig("Root/BackUp/KhoangThoiGianBackUp"))
         Assert.Equal("EINVOICENET", app.readNodeFileConfig("Root/Login/DataBaseName"))
         Assert.Equal("1", app.readNodeFileConfig("Root/DialUp/TuDongLayIP"))
-        app.RegWriteRegistry(Nothing, "Login", "User", "Nguyễn <A>")
+        Assert.True(app.RegWriteRegistry(Nothing, "Login", "User", "Nguyễn <A>"))
         Assert.Equal("Nguyễn <A>", app.RegReadRegistry(Nothing, "login", "user", "sa"))
         app.writeNodeFileConfig("Root/Login/UserID", "admin")
         app.writeNodeFileConfig("Root/Login/Port", "8080")
@@ -54,6 +54,8 @@ Public Class HelperTests
             Assert.Equal("Công ty ABC", app.RegReadRegistryWin(RegistryHive.CurrentUser, key, "TenDN"))
             Assert.Equal("Công ty ABC", app.GetRegistryKey(RegistryHive.CurrentUser, key, "TenDN"))
             Assert.Equal("", app.RegReadRegistryWin(RegistryHive.CurrentUser, key & "\Missing", "TenDN"))
+            Assert.True(app.RegistryCheck(RegistryHive.CurrentUser, key))
+            Assert.False(app.RegistryCheck(RegistryHive.CurrentUser, key & "\Missing"))
             app.SaveSetHLM("GarbeVikTests", "Sign", "Port", 8080)
             Assert.Equal("8080", app.GetSetHLM("GarbeVikTests", "Sign", "Port", "1"))
             Assert.Equal("1", app.GetSetHLM("GarbeVikTests", "Sign", "Host", "1"))
@@ -84,7 +86,14 @@ Public Class HelperTests
         Dim vnTime As Byte() = saved.Clone()
         Array.Clear(vnTime, 28, 64)
         Text.Encoding.Unicode.GetBytes(".VnTime").CopyTo(vnTime, 28)
+        Dim times As Byte() = saved.Clone()
+        Array.Clear(times, 28, 64)
+        Text.Encoding.Unicode.GetBytes("Times New Roman").CopyTo(times, 28)
         Try
+            metrics.SetValue("StatusFont", times)
+            app.glbIsFontUnicode_ToolTip = False
+            app.CheckFont()
+            Assert.True(app.glbIsFontUnicode_ToolTip)
             metrics.SetValue("CaptionFont", vnTime)
             metrics.SetValue("StatusFont", vnTime)
             app.CheckFont()
@@ -141,6 +150,9 @@ Public Class HelperTests
         Assert.Equal("x", app.CheckNullValueSetDefault(Nothing, "x"))
         Assert.Equal("x", app.CheckNullValueSetDefault("", "x"))
         Assert.Equal("abc", app.CheckNullValueSetDefault("abc", "x"))
+        Dim shown As String = Nothing
+        Assert.Equal("Kho mặc định", Failing(Function() app.CheckNullValueSetDefault(DBNull.Value, "Kho mặc định"), shown))
+        Assert.Null(shown)
         Assert.Equal(#1/31/2024#, app.StringToDate("31/01/2024", "DD/MM/YYYY"))
         Assert.Equal(#1/31/2024#, app.StringToDate("2024-01-31 13:45:10", MsgDateFormat))
         Assert.Equal(#1/31/2024 1:45:10 PM#, app.StringToDateTimeYYYYMMDDHHMMSS("20240131134510"))
@@ -152,7 +164,6 @@ Public Class HelperTests
         Assert.Equal(CStr(#1/31/2024#), app.XMLData("2024-01-31", MyDataType.DateType))
         Assert.Equal("", app.XMLData("2024-13-31", MyDataType.DateType))
         Assert.Equal("Hello", app.ConvertBase64StringToString("SGVsbG8="))
-        Dim shown As String = Nothing
         Assert.Equal("", Failing(Function() app.ConvertBase64StringToString("not base64!"), shown))
         Assert.StartsWith("ConvertBase64StringToString", shown)
     End Sub
