@@ -5,8 +5,18 @@
 set -e
 dir=$(mktemp -d)
 cd "$dir"
-openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -keyout key.pem -out cert.pem \
-  -subj "/CN=GarbeVik Test/UID=MST:0101234567" 2>/dev/null
+# Mono pairs the key with its certificate only when D is as long as the modulus and DP, DQ and
+# InverseQ half as long; a key with a shorter one (a few in a hundred) is made again.
+until [ -f key.pem ] && openssl rsa -in key.pem -text -noout | awk '
+  /^[a-zA-Z]/ { n = $1 }
+  /^ / { gsub(/[ :]/, ""); h[n] = h[n] $0 }
+  END { for (k in h) { sub(/^(00)+/, "", h[k]); l[k] = length(h[k]) }
+        m = l["modulus:"]
+        exit !(l["privateExponent:"] == m && 2 * l["exponent1:"] == m && 2 * l["exponent2:"] == m && 2 * l["coefficient:"] == m) }'
+do
+  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -keyout key.pem -out cert.pem \
+    -subj "/CN=GarbeVik Test/UID=MST:0101234567" 2>/dev/null
+done
 openssl x509 -in cert.pem -outform DER -out cert.cer
 openssl pkcs12 -export -in cert.pem -inkey key.pem -out cert.pfx -passout pass:test \
   -certpbe PBE-SHA1-3DES -keypbe PBE-SHA1-3DES -macalg sha1
