@@ -123,7 +123,8 @@ namespace EVTARO.CongKyService
         {
             foreach (DictionaryEntry de in Common.listCer)
             {
-                if (de.Key.ToString().IndexOf(mst) > -1)
+                // The subject must carry exactly this tax code, as "MST:" + mst ending one of its parts.
+                if (Array.Exists(de.Key.ToString().Split(','), part => part.Trim().EndsWith("MST:" + mst, StringComparison.Ordinal)))
                     return (X509Certificate2)de.Value;
             }
             return null;

@@ -68,10 +68,14 @@ public class CKSServiceTests : IClassFixture<ServiceFixture>
     public void J3_SignatureInvoices_SellerWithoutCertificate_FailsAndIsLogged()
     {
         string id = "HD-" + Guid.NewGuid();
-        DataInvoice[] result = client.SignatureInvoices(new[] { Invoice("HD3", "0101234567"), Invoice(id, "0108888888") });
+        DataInvoice[] result = client.SignatureInvoices(new[] { Invoice("HD3", "0101234567"), Invoice(id, "0108888888"),
+            Invoice("HD4", "01234567"), Invoice("HD5", "") });
         Assert.Equal(1, result[0].Status);
         Assert.True(Verifies(result[0].XmlContent));
         Assert.Equal(-1, result[1].Status);
+        // a tax code that is only part of the certificate's, or none, finds no certificate
+        Assert.Equal(-1, result[2].Status);
+        Assert.Equal(-1, result[3].Status);
         Assert.Equal("Không tìm thấy chữ ký số", result[1].XmlContent);
         Assert.Contains("#Message: " + id + " _ Không tìm thấy chữ ký số.",
             File.ReadAllText(AppDomain.CurrentDomain.BaseDirectory + "CongKyService.txt"));
