@@ -448,11 +448,11 @@ Public Class clsMyAppParent
             strConnStr = String.Format("Server={0};Database={1};User ID={2};Password={3};Trusted_Connection=False;", glbDatabaseServerK3, glbDatabaseNameK3, glbDatabaseUserK3, glbDatabasePasswordK3)
             glbConnK3.ConnectionString = strConnStr
             glbConnK3.Open()
+            blnRS = True
+            glbIsConnnectedK3 = blnRS
             If isAccess = False Then
                 SQLExecuteSQLK3("Set dateformat  ymd ")
             End If
-            blnRS = True
-            glbIsConnnectedK3 = blnRS
         Catch ex As Exception
             ErrHandle(ex, "SQLOpenConnK3", "Connection string error: " & String.Format("Server={0};Database={1}", glbDatabaseServerK3, glbDatabaseNameK3))
         End Try
@@ -481,13 +481,13 @@ Public Class clsMyAppParent
             End If
             'Chi co kieu Access phan biet chu hoa va thuong GLbCustomsAdmin & glbCustomsADMIN
             glbConn.Open()
+            blnRS = True
+            glbIsConnnected = blnRS
             If isAccess = False Then
                 ' Fixes SQL Server's date order to year-month-day for this session. String dates
                 ' in queries then parse the same whatever the login's language.
                 SQLExecuteSQL("Set dateformat  ymd ")
             End If
-            blnRS = True
-            glbIsConnnected = blnRS
         Catch ex As Exception
         End Try
         Return blnRS
@@ -898,8 +898,8 @@ Public Class clsMyAppParent
             dt = Nothing
             ' The caller's adapter and command are disposed on every path, so each call needs new
             ' ones.
-            sqlDataAdapter.Dispose()
-            sqlCommand.Dispose()
+            If sqlDataAdapter IsNot Nothing Then sqlDataAdapter.Dispose()
+            If sqlCommand IsNot Nothing Then sqlCommand.Dispose()
         End Try
 
         Return reVal
@@ -1159,9 +1159,11 @@ Public Class clsMyAppParent
             Dim bytArr As Byte() = Nothing
             If Not regK Is Nothing Then
                 bytArr = CType(regK.GetValue(ValueName), Byte())
+                regK.Close()
             End If
             Dim i As Long
-            ' The loop assumes the value exists and is binary.
+            ' A missing key or value gives "". The loop assumes a value that exists is binary.
+            If bytArr Is Nothing Then Return reVal
             For i = 0 To bytArr.Length - 1
                 reVal = reVal + (CStr(String.Format("{0:X2} ", bytArr(i))))
             Next i
@@ -1682,7 +1684,8 @@ Public Class clsMyAppParent
         frmMsg.DefaultCommand = btnDefault
         Me.SetFontTitleForm(frmMsg)
         frmMsg.ShowDialog()
-        Return frmMsg.ResultMessage
+        MsgBox = frmMsg.ResultMessage
+        frmMsg.Dispose()
     End Function
 
     Public Sub CheckFont()
@@ -1822,7 +1825,7 @@ Public Class clsMyAppParent
 
 
     Public Sub SetToolTipFontControl(ByVal ttp As System.Windows.Forms.ToolTip, ByVal ctl As Control, ByVal strTitle As String)
-        If glbIsFontUnicode_ToolTip Then
+        If Not glbIsFontUnicode_ToolTip Then
             ttp.SetToolTip(ctl, Me.ConvertFontUnicode2TCVN(strTitle))
         Else
             ttp.SetToolTip(ctl, strTitle)
@@ -1854,7 +1857,9 @@ Public Class clsMyAppParent
     ''' column "TID". A table without that column makes the assignment throw.
     ''' </summary>
     Private Sub SQLAdapterRowUpdatedGetID(ByVal sender As Object, ByVal e As SqlRowUpdatedEventArgs)
-        Dim cmd As New SqlClient.SqlCommand("SELECT IDENT_CURRENT('" & e.Row.Table.TableName & "')", e.Command.Connection)
+        ' Only an inserted row gets a new identity: @@IDENTITY, the last one made on this connection.
+        If e.StatementType <> StatementType.Insert Then Return
+        Dim cmd As New SqlClient.SqlCommand("SELECT @@IDENTITY", e.Command.Connection)
         ' The lookup runs inside the insert's transaction. A SqlCommand on a connection with a
         ' pending transaction is rejected unless its Transaction is set.
         cmd.Transaction = e.Command.Transaction
@@ -2069,7 +2074,7 @@ Public Class clsMyAppParent
             glbCHUOI_BAO_MAT = (ds.Tables(0).Rows(0).Item("CHUOI_BAO_MAT") & "")
             ' A null or non-numeric MAX_INV gives 0.
             glbMaxInvoiceTransaction = CLng(CheckNullNumber(ds.Tables(0).Rows(0).Item("MAX_INV")))
-            glbPRE_SYSTEMCODE = CheckNullString(ds.Tables(0).Rows(0).Item("PRE_SYSTEMCODE"))
+            glbPRE_SYSTEMCODE = CheckNullValueSetDefault(ds.Tables(0).Rows(0).Item("PRE_SYSTEMCODE"), glbPRE_SYSTEMCODE)
             EVTARO_SYSTEMCODE = CheckNullString(ds.Tables(0).Rows(0).Item("SYSTEM_CODE"))
         End If
     End Sub

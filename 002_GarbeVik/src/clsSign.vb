@@ -19,9 +19,9 @@ Public Class clsSign
     ''' </summary>
     Public Shared certificate As X509Certificate2
 
-    Public Declare Function InternetGetConnectedState Lib "wininet.dll" (ByRef lpdwFlags As Long, _
-                                                     ByVal dwReserved As Long) _
-                                                   As Long
+    Public Declare Function InternetGetConnectedState Lib "wininet.dll" (ByRef lpdwFlags As Integer, _
+                                                     ByVal dwReserved As Integer) _
+                                                   As Integer
     Private Shared WithEvents timer As Timer
     Public count As Long
 
@@ -58,6 +58,7 @@ Public Class clsSign
         SetTitleFont(_fr)
         _fr.ShowDialog()
         MsgBox = _fr.ResultMessage
+        _fr.Dispose()
     End Function
     '-- Set font label Title cho form
     Public Shared Sub SetTitleFont(ByVal frm As Form, Optional ByVal isTitleChange As Boolean = False)
@@ -126,8 +127,8 @@ Public Class clsSign
 
         certificate = GetCertificate(frm.Handle, descCert, msgCert)
         ' The certificate is looked up again in CurrentUser\My by serial number. The picker also
-        ' lists the TrustedPeople and AddressBook stores.
-        certificate = mdSignPKCS7.FindCertificate(System.Security.Cryptography.X509Certificates.StoreLocation.CurrentUser, System.Security.Cryptography.X509Certificates.StoreName.My, System.Security.Cryptography.X509Certificates.X509FindType.FindBySerialNumber, certificate.SerialNumber)
+        ' lists the TrustedPeople and AddressBook stores. A cancelled picker leaves Nothing.
+        If certificate IsNot Nothing Then certificate = mdSignPKCS7.FindCertificate(System.Security.Cryptography.X509Certificates.StoreLocation.CurrentUser, System.Security.Cryptography.X509Certificates.StoreName.My, System.Security.Cryptography.X509Certificates.X509FindType.FindBySerialNumber, certificate.SerialNumber)
         frm.Close()
 
         '-- Hàm check nếu không lấy được rsaCsp thì vào catch để xử lý
@@ -179,6 +180,7 @@ Public Class clsSign
         Dim store As X509Store = New X509Store(StoreName.TrustedPeople, StoreLocation.CurrentUser)
         store.Open(OpenFlags.ReadOnly)
         storeCollection = store.Certificates
+        store.Close()
         store = New X509Store(StoreName.AddressBook, StoreLocation.CurrentUser)
         store.Open(OpenFlags.ReadOnly)
         storeCollection.AddRange(store.Certificates)

@@ -41,15 +41,6 @@ Public Class frmMsgBox
             lblMsg.Width = lblMsg.Width - (lblMsg.Width / 2)
             Me.Width = Me.Width - (Me.Width / 2)
             Panel1.Width = Panel1.Width - (Panel1.Width / 2)
-            ' Minimum widths keep two or three buttons inside the halved form.
-            If StyleMessage = Windows.Forms.MessageBoxButtons.YesNo AndAlso Me.Width < 220 Then
-                Me.Width = 220
-                Panel1.Width = 220
-            End If
-            If StyleMessage = Windows.Forms.MessageBoxButtons.YesNoCancel AndAlso Me.Width < 320 Then
-                Me.Width = 320
-                Panel1.Width = 320
-            End If
         Else
             ' Six pixels per character past 15. A 40-character line adds 150, so the 300-pixel
             ' label becomes 150 + 150 = 300.
@@ -57,6 +48,15 @@ Public Class frmMsgBox
             lblMsg.Width = lblMsg.Width - (lblMsg.Width / 2) + IncreaseWide
             Me.Width = Me.Width - (Me.Width / 2) + IncreaseWide
             Panel1.Width = Panel1.Width - (Panel1.Width / 2) + IncreaseWide
+        End If
+        ' Minimum widths keep two or three buttons inside the halved form.
+        If StyleMessage = Windows.Forms.MessageBoxButtons.YesNo AndAlso Me.Width < 220 Then
+            Me.Width = 220
+            Panel1.Width = 220
+        End If
+        If StyleMessage = Windows.Forms.MessageBoxButtons.YesNoCancel AndAlso Me.Width < 320 Then
+            Me.Width = 320
+            Panel1.Width = 320
         End If
         If sMsg.Length > maxLine Then
             ' Thirteen pixels per extra line. Six lines against maxLine 4 add 26. Icons move half

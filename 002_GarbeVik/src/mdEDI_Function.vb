@@ -32,7 +32,11 @@ Module mdEDI_Function
             ElseIf LengField(FieldValue) = FieldLen * 3 Then
                 FieldOut = FieldValue
             Else
-                FieldOut = FieldValue.Substring(0, FieldLen * 3)
+                ' Keeps the leftmost characters that fit in FieldLen * 3 bytes.
+                FieldOut = FieldValue
+                While LengField(FieldOut) > FieldLen * 3
+                    FieldOut = FieldOut.Substring(0, FieldOut.Length - 1)
+                End While
             End If
         ElseIf FieldType = EDI_Type.n Then
             EDI_Number = format_EDI_Number(FieldValue)
@@ -42,7 +46,8 @@ Module mdEDI_Function
             ElseIf Len(EDI_Number) = FieldLen Then
                 FieldOut = EDI_Number
             Else
-                EDI_Number = EDI_Number.Substring(0, FieldLen)
+                ' Only decimals are cut: the digits before the dot stay, so the value keeps its size.
+                EDI_Number = format_EDI_Number2(EDI_Number.Substring(0, Math.Max(FieldLen, InStr(EDI_Number & ".", ".") - 1)))
                 FieldOut = String.Format("{0," & FieldLen & "}", EDI_Number)
             End If
         ElseIf FieldType = EDI_Type.d Then

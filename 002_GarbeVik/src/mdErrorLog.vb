@@ -46,6 +46,7 @@ Module mdErrorLog
 
         Catch e As Exception
         Finally
+            If fs1 IsNot Nothing Then fs1.Close()
             fs1 = Nothing
             fs = Nothing
             fileInf = Nothing

@@ -74,9 +74,21 @@ Public Class DatabaseTests
         ds = app.SQLOpenDataSet(sql, "SYSPARA")
         Dim row = ds.Tables(0).Rows.Add()
         row("Code") = "I" & Mark
+        ' another session inserts a row between this insert and its identity lookup
+        Dim other = Connected()
+        Dim insertElsewhere As SqlRowUpdatedEventHandler = Sub() other.SQLExecuteSQL("INSERT INTO SYSPARA (Code) VALUES ('O" & Mark & "')")
+        AddHandler CType(app.glbDataAdapter, SqlDataAdapter).RowUpdated, insertElsewhere
         Assert.Equal(1, app.SQLUpdateDatasetGetID(sql, "SYSPARA", ds))
+        RemoveHandler CType(app.glbDataAdapter, SqlDataAdapter).RowUpdated, insertElsewhere
         Assert.Equal(CInt(app.SQLExecuteScalar("SELECT SYSPARAID FROM SYSPARA WHERE Code = 'I" & Mark & "'")), row("SYSPARAID"))
         Assert.Equal(DataRowState.Unchanged, row.RowState)
+        ' an updated row keeps its key
+        sql = "SELECT * FROM SYSPARA WHERE Code = 'U" & Mark & "'"
+        ds = app.SQLOpenDataSet(sql, "SYSPARA")
+        Dim id As Object = ds.Tables(0).Rows(0)("SYSPARAID")
+        ds.Tables(0).Rows(0)("VELNONEXString") = "ba"
+        Assert.Equal(1, app.SQLUpdateDatasetGetID(sql, "SYSPARA", ds))
+        Assert.Equal(id, ds.Tables(0).Rows(0)("SYSPARAID"))
     End Sub
 
     <Fact>
@@ -97,6 +109,7 @@ Public Class DatabaseTests
         Assert.Equal(-1, Run(bad, clsMyAppParent.TypeExecuteSQL.ExecuteScalar))
         Assert.Null(Run(bad, clsMyAppParent.TypeExecuteSQL.ExecuteReturnDataset))
         Assert.Null(Run(bad, clsMyAppParent.TypeExecuteSQL.ExecuteReturnDatatable))
+        Assert.Null(app.SQLExecuteWithTransaction(count, clsMyAppParent.TypeExecuteSQL.ExecuteScalar, Nothing, New SqlDataAdapter, conn))
         tx.Rollback()
         Assert.Equal(0, CInt(app.SQLExecuteScalar(count)))
         Dim log As String = File.ReadAllText(Path.Combine(Environment.CurrentDirectory, "GARBEVIKLOG.txt"))
@@ -109,6 +122,10 @@ Public Class DatabaseTests
         Dim app As New clsMyAppParent With {.glbDatabaseServerK3 = Server, .glbDatabaseNameK3 = "GarbeVik",
             .glbDatabaseUserK3 = "sa", .glbDatabasePasswordK3 = "GarbeVik", .glbDataAdapterK3 = New SqlDataAdapter}
         Assert.True(app.SQLOpenConnK3())
+        ' a query may come first
+        Dim shown As String = Nothing
+        Assert.Equal(0, Failing(Function() app.SQLOpenDataSetK3("SELECT * FROM SYSPARA WHERE Code = 'K" & Mark & "'", "K3"), shown).Tables("K3").Rows.Count)
+        Assert.Null(shown)
         Assert.Equal(1, app.SQLExecuteSQLK3("INSERT INTO SYSPARA (Code, VELNONEXNumber) VALUES ('K" & Mark & "', 3)"))
         Dim ds = app.SQLOpenDataSetK3("SELECT * FROM SYSPARA WHERE Code = 'K" & Mark & "'", "K3")
         Assert.Equal(3.0, ds.Tables("K3").Rows(0)("VELNONEXNumber"))
@@ -155,6 +172,11 @@ Public Class DatabaseTests
         app.Key_MADN = "none" & Mark
         app.LoadHoaDonXacThucConfig()
         Assert.Equal("ABC", app.glbPRE_SYSTEMCODE)
+        ' a row without a prefix keeps the current one
+        app.Key_MADN = "P" & Mark
+        app.SQLExecuteSQL("INSERT INTO DCONFIG_XACTHUC VALUES ('P" & Mark & "', NULL, N'', 5, 'SYS2')")
+        app.LoadHoaDonXacThucConfig()
+        Assert.Equal(("ABC", "SYS2"), (app.glbPRE_SYSTEMCODE, app.EVTARO_SYSTEMCODE))
         app.LoadMailServerConfig()
         Assert.Equal(("", "", "", ""), (app.glbHost_Mail, app.glbServerMailName, app.glbServerMailPass, app.glbHost_Port))
 

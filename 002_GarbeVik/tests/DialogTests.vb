@@ -6,11 +6,14 @@ Public Class DialogTests
     Private Const Rule As String = "==================================================="
     ''' <summary>What the last message box showed: its message, its visible buttons, its default button.</summary>
     Private shown As String
+    ''' <summary>Where the last message box put its visible buttons: their left edges.</summary>
+    Private layout As String
 
     Private Function Answer(ByVal press As String, ByVal show As Func(Of Long)) As Long
         WhenOpen(Of GarbeVik.frmMsgBox)(Sub(f)
-                                            Dim visible = From b In {f.cmdOK, f.cmdYes, f.cmdNo, f.cmdCancel} Where b.Visible Select b.Name
-                                            shown = f.lblMsg.Text & "|" & String.Join(",", visible) & "|" & CType(f.AcceptButton, Button).Name
+                                            Dim visible = From b In {f.cmdOK, f.cmdYes, f.cmdNo, f.cmdCancel} Where b.Visible
+                                            shown = f.lblMsg.Text & "|" & String.Join(",", visible.Select(Function(b) b.Name)) & "|" & CType(f.AcceptButton, Button).Name
+                                            layout = String.Join(",", visible.Select(Function(b) b.Left))
                                             CType(f.Panel1.Controls(press), Button).PerformClick()
                                         End Sub)
         Return show()
@@ -25,6 +28,10 @@ Public Class DialogTests
         Assert.Equal("Tiếp tục?|cmdYes,cmdNo|cmdNo", shown)
         Assert.Equal(CLng(DialogResult.No), Answer("cmdNo", Function() app.MsgBox("Lưu hóa đơn?", MessageBoxButtons.YesNoCancel, MessageBoxDefaultButton.Button3)))
         Assert.Equal("Lưu hóa đơn?|cmdYes,cmdNo,cmdCancel|cmdCancel", shown)
+        ' a line a little over 15 characters keeps the three buttons where a short one has them
+        Dim shortLayout As String = layout
+        Assert.Equal(CLng(DialogResult.Cancel), Answer("cmdCancel", Function() app.MsgBox("Lưu hóa đơn này?", MessageBoxButtons.YesNoCancel)))
+        Assert.Equal(shortLayout, layout)
     End Sub
 
     <Fact>

@@ -40,15 +40,17 @@ Public Class EnvelopeTests
         ' an: padded right, truncated left-most
         Assert.Equal("ab   " & vbCrLf, GarbeVik.EDI_Create_Field("ab", 5, GarbeVik.EDI_Type.an))
         Assert.Equal("abc" & vbCrLf, GarbeVik.EDI_Create_Field("abcdef", 3, GarbeVik.EDI_Type.an))
-        ' n: trailing zeros dropped, right-aligned, truncated
+        ' n: trailing zeros dropped, right-aligned, only decimals cut
         Assert.Equal("  12.5" & vbCrLf, GarbeVik.EDI_Create_Field("12.500", 6, GarbeVik.EDI_Type.n))
         Assert.Equal("3" & vbCrLf, GarbeVik.EDI_Create_Field("3.000", 1, GarbeVik.EDI_Type.n))
-        Assert.Equal("123" & vbCrLf, GarbeVik.EDI_Create_Field("12345", 3, GarbeVik.EDI_Type.n))
+        Assert.Equal("12345" & vbCrLf, GarbeVik.EDI_Create_Field("12345", 3, GarbeVik.EDI_Type.n))
+        Assert.Equal(" 123" & vbCrLf, GarbeVik.EDI_Create_Field("123.45", 4, GarbeVik.EDI_Type.n))
         Assert.Equal(".50", GarbeVik.format_EDI_Number(".50"))
         Assert.Equal("100", GarbeVik.format_EDI_Number("100"))
         ' v: width in UTF-8 bytes, three a position
         Assert.Equal("Hà   " & vbCrLf, GarbeVik.EDI_Create_Field("Hà", 2, GarbeVik.EDI_Type.v))
         Assert.Equal("abcdef" & vbCrLf, GarbeVik.EDI_Create_Field("abcdefgh", 2, GarbeVik.EDI_Type.v))
+        Assert.Equal("H" & vbCrLf, GarbeVik.EDI_Create_Field("Hộ", 1, GarbeVik.EDI_Type.v))
         ' d: right-aligned, never truncated
         Assert.Equal("  2024-01-31" & vbCrLf, GarbeVik.EDI_Create_Field("2024-01-31", 12, GarbeVik.EDI_Type.d))
         Assert.Equal("2024-01-31" & vbCrLf, GarbeVik.EDI_Create_Field("2024-01-31", 4, GarbeVik.EDI_Type.d))

@@ -67,6 +67,10 @@ Public Class HelperTests
         Assert.Equal(92 * 3, hex.Length)
         Assert.StartsWith("F4 FF FF FF 00 00 00 00 ", hex)
         Assert.Contains("53 00 65 00 67 00 6F 00 65 00 20 00 55 00 49 00 ", hex)
+        ' a missing value gives "" and opens no error dialog
+        Dim shown As String = Nothing
+        Assert.Equal("", Failing(Function() app.RegReadRegistry_Binary(RegistryHive.CurrentUser, WindowMetrics, "NoFont"), shown))
+        Assert.Null(shown)
     End Sub
 
     <Fact>
@@ -79,6 +83,9 @@ Public Class HelperTests
         app.SetFontTitleForm(frm)
         app.SetTitleFont(frm)
         Assert.Equal("Hóa đơn", frm.Text)
+        Dim tip As New ToolTip
+        app.SetToolTipFontControl(tip, frm, "Lưu hóa đơn")
+        Assert.Equal("Lưu hóa đơn", tip.GetToolTip(frm))
 
         ' A desktop whose fonts are not Unicode (.VnTime): titles and tooltips are converted to TCVN3.
         Dim metrics As RegistryKey = Registry.CurrentUser.OpenSubKey(WindowMetrics, True)
@@ -123,6 +130,8 @@ Public Class HelperTests
         frm.Controls.Add(strip)
         app.SetToolTipFont(frm)
         Assert.Equal("L­u hãa ®¬n", strip.Items(0).ToolTipText)
+        app.SetToolTipFontControl(tip, frm, "Lưu hóa đơn")
+        Assert.Equal("L­u hãa ®¬n", tip.GetToolTip(frm))
 
         ' Trebuchet MS: both flags, titles lose their accents.
         app.glbIsFontUnicode_FormTitle = True

@@ -27,6 +27,12 @@ Public Class PickerTests
         Assert.False(GarbeVik.clsSign.swich_SignDigital("Tờ khai 101234567890"))
         Assert.Equal("Thiết bị chưa được kết nối với máy tính!", message)
 
+        ' a cancelled picker: False, the same message, and the helper form is closed
+        WhenOpen(Of GarbeVik.frmX509Select)(Sub(f) f.cmdCancel.PerformClick())
+        WhenOpen(Of GarbeVik.frmMsgBox)(Sub(f) f.cmdOK.PerformClick())
+        Assert.False(GarbeVik.clsSign.swich_SignDigital("Tờ khai 101234567890"))
+        Assert.Empty(Application.OpenForms.OfType(Of GarbeVik.frmChuKySo)())
+
         WhenOpen(Of GarbeVik.frmX509Select)(Sub(f) f.cmdCancel.PerformClick())
         Assert.Null(GarbeVik.clsSign.GetCertificate(IntPtr.Zero, "Chọn chứng thư số", "Danh sách"))
     End Sub
