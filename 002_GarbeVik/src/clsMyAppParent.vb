@@ -53,7 +53,7 @@ Public Class clsMyAppParent
     'An hien chiet khau
     '#Note: Ko an 1, an 2
     Public glbIsHienCotChietKhau As Integer
-    '[3]--------------------------------------------------------------------------------
+    '--------------------------------------------------------------------------------------
     'Lua chon xuat hoa don gtri gia tang theo tung san pham hay mot doi tuong 0 la gop,1 la tung doi tuong ton kho
     Public glbIsHoaDonGTGTNhieuTS As Integer
     'An thue GTGT
@@ -776,7 +776,7 @@ Public Class clsMyAppParent
         Try
             ' @@IDENTITY is the last identity value created on this connection in any scope,
             ' including by triggers.
-            strSQL = String.Format("SELECT @@IDENTITY as ID")
+            strSQL = "SELECT @@IDENTITY as ID"
             ' Returns 0 when not connected or when the result is not numeric. The placeholder
             ' object from a failed SQLExecuteScalar counts as not numeric.
             reVal = CLng(Me.CheckNullNumber(Me.SQLExecuteScalar(strSQL)))
@@ -823,9 +823,7 @@ Public Class clsMyAppParent
             dt = SQLOpenDataTable(strSQL, strTableName)
 
             If dt.Rows.Count > 0 Then
-                If dt.Rows.Count > 0 Then
-                    reVal = dt.Rows(0)
-                End If
+                reVal = dt.Rows(0)
             End If
         Catch ex As Exception
             ErrHandle(ex, "SQLOpenFirstDataRow", "SQL error: " & strSQL)
@@ -872,7 +870,7 @@ Public Class clsMyAppParent
                     sqlDataAdapter.Fill(dt)
                     reVal = dt
                 Case Else
-                    MsgBox("Phương thức chưa được thực hiện.", 0)
+                    MsgBox("Phương thức chưa được thực hiện.", MessageBoxButtons.OK)
                     reVal = Nothing
             End Select
         Catch ex As Exception
@@ -890,7 +888,7 @@ Public Class clsMyAppParent
                 Case clsMyAppParent.TypeExecuteSQL.ExecuteReturnDatatable
                     reVal = Nothing
                 Case Else
-                    MsgBox("Phương thức chưa được thực hiện.", 0)
+                    MsgBox("Phương thức chưa được thực hiện.", MessageBoxButtons.OK)
                     reVal = Nothing
             End Select
         Finally
@@ -1099,7 +1097,7 @@ Public Class clsMyAppParent
     ''' Root/REGISTRY/&lt;KEY&gt;/&lt;VALUENAME&gt; in upper case. For example, Key "Login" and
     ''' ValueName "User" give "Root/REGISTRY/LOGIN/USER".
     ''' </summary>
-    Public Function RegReadRegistry(ByVal Hive1 As Object, ByVal Key As String, ByVal ValueName As String, Optional ByVal defaultValue As String = "") As String
+    Public Function RegReadRegistry(ByVal Hive As Object, ByVal Key As String, ByVal ValueName As String, Optional ByVal defaultValue As String = "") As String
         Dim reVal As String = String.Empty
 
         Try
@@ -1165,7 +1163,7 @@ Public Class clsMyAppParent
             ' A missing key or value gives "". The loop assumes a value that exists is binary.
             If bytArr Is Nothing Then Return reVal
             For i = 0 To bytArr.Length - 1
-                reVal = reVal + (CStr(String.Format("{0:X2} ", bytArr(i))))
+                reVal = reVal + String.Format("{0:X2} ", bytArr(i))
             Next i
         Catch ex As Exception
             ErrHandle(ex, "RegReadRegistry_Binary")
@@ -1176,7 +1174,7 @@ Public Class clsMyAppParent
 
 
     ' Ghi du lieu vao registry
-    Public Function RegWriteRegistry(ByVal ParentKeyHive1 As Object, ByVal SubKeyName As String, ByVal ValueName As String, ByVal Value As Object) As Boolean
+    Public Function RegWriteRegistry(ByVal ParentKeyHive As Object, ByVal SubKeyName As String, ByVal ValueName As String, ByVal Value As Object) As Boolean
         Try
             Dim xmlDocFaHai As New XmlDocument
             Call createFileConfigIfNotExists()
@@ -1529,9 +1527,9 @@ Public Class clsMyAppParent
                 ' filled in this way.
                 If oNodeSelect Is Nothing Then
                     'add thêm node ko tồn tại.
-                    Dim rotNode As XmlNode = oXml.SelectSingleNode("Root")
+                    Dim rootNode As XmlNode = oXml.SelectSingleNode("Root")
                     oNodeSelect = oXml.CreateNode(XmlNodeType.Element, Replace(strNodeName, "Root/", ""), "")
-                    rotNode.AppendChild(oNodeSelect)
+                    rootNode.AppendChild(oNodeSelect)
                 End If
                 oNodeSelect.AppendChild(oNode)
                 oXml.Save(AppStartupPath & "\" & CONFIG_FILE)
@@ -1652,8 +1650,6 @@ Public Class clsMyAppParent
                     XMLData = Replace(XMLData, "&", "&amp;")
                     XMLData = Replace(XMLData, ">", "&gt;")
                     XMLData = Replace(XMLData, "<", "&lt;")
-
-                    XMLData = XMLData
                 End If
             Case MyDataType.NumericType
                 If IsNumeric(strValue) Then
@@ -1759,9 +1755,7 @@ Public Class clsMyAppParent
                         frm.Text = Me.ConvertFontUnicode2TCVN(frm.Text)
                         ArrForm.Add(frm.Text, frm.Name)
                     Else
-                        If ArrForm.Contains(frm.Name) Then
-                            frm.Text = ArrForm.Item(frm.Name).ToString
-                        End If
+                        frm.Text = ArrForm.Item(frm.Name).ToString
                     End If
                 End If
             End If
@@ -1833,7 +1827,7 @@ Public Class clsMyAppParent
     End Sub
 
     Private Function ConvertHex2ASCII(ByVal hexValue As String) As String
-        Dim I, J As Integer
+        Dim I As Integer
         Dim strHex As String = hexValue
         Dim strChar As String
         Dim strASCII As String
@@ -1977,7 +1971,7 @@ Public Class clsMyAppParent
             cmd.CommandText = "ReIndexAll"
             cmd.CommandType = CommandType.StoredProcedure
             cmd.ExecuteNonQuery()
-            MsgBox("Đã thực hiện xong", 0)
+            MsgBox("Đã thực hiện xong", MessageBoxButtons.OK)
         Catch ex As Exception
             ErrHandle(ex, "ToiUuCSDL")
         End Try
@@ -2125,9 +2119,7 @@ Public Class clsMyAppParent
                         frm.Text = FontUnicode2TCVN(frm.Text)
                         ArrForm.Add(frm.Text, frm.Name)
                     Else
-                        If ArrForm.Contains(frm.Name) Then
-                            frm.Text = ArrForm.Item(frm.Name).ToString
-                        End If
+                        frm.Text = ArrForm.Item(frm.Name).ToString
                     End If
                 End If
             End If
@@ -2171,14 +2163,13 @@ Public Class clsMyAppParent
     End Function
 
     ''' <summary>
-    ''' This gives the same mapping as ConvertFontTCVN2Unicode. The table searched is the one held
-    ''' in strUnicode, and output comes from strTCVN3. On error it returns Nothing rather than "".
+    ''' Same mapping as ConvertFontTCVN2Unicode. On error it returns Nothing rather than "".
     ''' </summary>
     Public Function FontTCVN2Unicode(ByVal Data As String) As String
         Dim I, J As Integer
         Try
-            Dim strTCVN3 As String = "áàảãạăắằẳẵặâấầẩẫậéèẻẽẹêếềểễệíìỉĩịóòỏõọôốồổỗộơớờởỡợúùủũụưứừửữựýỳỷỹỵđÁÀẢÃẠĂẮẰẲẴẶÂẤẦẨẪẬÉÈẺẼẸÊẾỀỂỄỆÍÌỈĨỊÓÒỎÕỌÔỐỒỔỖỘƠỚỜỞỠỢÚÙỦŨỤƯỨỪỬỮỰÝỲỶỸỴĐÐ"
-            Dim strUnicode As String = "¸µ¶·¹¨¾»¼½Æ©ÊÇÈÉËÐÌÎÏÑªÕÒÓÔÖÝ×ØÜÞãßáâä«èåæçé¬íêëìîóïñòô" & ChrW(&HAD) & "øõö÷ùýúûüþ®¸µ¶·¹¡¾»¼½Æ¢ÊÇÈÉËÐÌÎÏÑ£ÕÒÓÔÖÝ×ØÜÞãßáâä¤èåæçé¥íêëìîóïñòô¦øõö÷ùýúûüþ§§"
+            Dim strUnicode As String = "áàảãạăắằẳẵặâấầẩẫậéèẻẽẹêếềểễệíìỉĩịóòỏõọôốồổỗộơớờởỡợúùủũụưứừửữựýỳỷỹỵđÁÀẢÃẠĂẮẰẲẴẶÂẤẦẨẪẬÉÈẺẼẸÊẾỀỂỄỆÍÌỈĨỊÓÒỎÕỌÔỐỒỔỖỘƠỚỜỞỠỢÚÙỦŨỤƯỨỪỬỮỰÝỲỶỸỴĐÐ"
+            Dim strTCVN3 As String = "¸µ¶·¹¨¾»¼½Æ©ÊÇÈÉËÐÌÎÏÑªÕÒÓÔÖÝ×ØÜÞãßáâä«èåæçé¬íêëìîóïñòô" & ChrW(&HAD) & "øõö÷ùýúûüþ®¸µ¶·¹¡¾»¼½Æ¢ÊÇÈÉËÐÌÎÏÑ£ÕÒÓÔÖÝ×ØÜÞãßáâä¤èåæçé¥íêëìîóïñòô¦øõö÷ùýúûüþ§§"
 
             If Data = "" Then
                 FontTCVN2Unicode = ""
@@ -2188,9 +2179,9 @@ Public Class clsMyAppParent
             Dim aStr As New System.Text.StringBuilder(Data.Length)
 
             For I = 0 To Data.Length - 1
-                J = strUnicode.IndexOf(Data(I))
+                J = strTCVN3.IndexOf(Data(I))
                 If J >= 0 Then
-                    aStr.Append(strTCVN3(J))
+                    aStr.Append(strUnicode(J))
                 Else
                     aStr.Append(Data(I))
                 End If
