@@ -18,9 +18,7 @@ Public Class clsEDI_Parent
         Dim Content_Type As String
         Dim Content_Transfer_Encoding As String
         Dim Content_Disposition As String
-        Dim strResults As String
 
-        strResults = ""
         Content_Type = "Content-Type: application/x-pkcs7-signature; name=""smime.p7s"""
         Content_Transfer_Encoding = "Content-Transfer-Encoding: base64"
         Content_Disposition = "Content-Disposition: attachment; filename=""smime.p7s"""
@@ -28,7 +26,7 @@ Public Class clsEDI_Parent
         ' Each width is the text's own length. The +2 and +4 count the dashes added around the
         ' boundary, so a 10-character boundary gives 12 and 14. Keep these in step if the literals
         ' change.
-        createMultiPart_PKCS7 = strResults & _
+        createMultiPart_PKCS7 = _
             EDI_Create_Field("--" & Boundary_Split, Len(Boundary_Split) + 2, EDI_Type.an) & _
             EDI_Create_Field(Content_Type, Len(Content_Type), EDI_Type.an) & _
             EDI_Create_Field(Content_Transfer_Encoding, Len(Content_Transfer_Encoding), EDI_Type.an) & _

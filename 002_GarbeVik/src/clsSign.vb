@@ -35,16 +35,13 @@ Public Class clsSign
     '--- Trả về giá trị coi là có chữ ký
     Public Shared Function Sign(ByVal strData As String, ByVal Certificate As X509Certificate2, _
                                 ByRef strDataOut As String) As Boolean
-        Dim kq As Boolean = mdSignPKCS7.Sign_PKCS7(strData, Certificate, strDataOut)
-        Return kq
+        Return mdSignPKCS7.Sign_PKCS7(strData, Certificate, strDataOut)
     End Function
 
 
     Public Shared Function SignV4(ByVal strData As String, ByVal Certificate As X509Certificate2, _
                                 ByRef strDataOut As String, ByRef strCert As String) As Boolean
-
-        Dim kq As Boolean = mdSignPKCS7.SignDigital(strData, Certificate, strDataOut, strCert)
-        Return kq
+        Return mdSignPKCS7.SignDigital(strData, Certificate, strDataOut, strCert)
     End Function
     ''' <summary>
     ''' Shows frmMsgBox modally and returns its ResultMessage once the form has closed.
@@ -87,16 +84,15 @@ Public Class clsSign
         Dim strMULTIPART As String = Me.createMultiPart_PKCS7(sign_PKCS7_Base64, boundary_split)
         ' The layout is the opening "--boundary" line, the EDI text, then the signature part,
         ' which ends with "--boundary--".
-        Return "--" & boundary_split & vbCrLf & strEDI & vbCrLf & strMULTIPART & ""
+        Return "--" & boundary_split & vbCrLf & strEDI & vbCrLf & strMULTIPART
     End Function
     Public Function createMultiPart_PKCS7(ByVal strPKCS7_Base64 As String, ByVal Boundary_Split As String) As String
-        Dim ret As String = ""
         Dim ContentType As String = "Content-Type: application/x-pkcs7-signature; name=""smime.p7s"""
         Dim ContentTransferEncoding As String = "Content-Transfer-Encoding: base64"
         Dim Content_Disposition As String = "Content-Disposition: attachment; filename=""smime.p7s"""
         ' Each field length counts the dashes added around the boundary. For a 36-character
         ' boundary, the opening line is 38 characters and the closing line is 40.
-        createMultiPart_PKCS7 = ret & mdEDI_Function.EDI_Create_Field("--" & Boundary_Split, Len(Boundary_Split) + 2, mdEDI_Function.EDI_Type.an) & mdEDI_Function.EDI_Create_Field(ContentType, Len(ContentType), mdEDI_Function.EDI_Type.an) & mdEDI_Function.EDI_Create_Field(ContentTransferEncoding, Len(ContentTransferEncoding), mdEDI_Function.EDI_Type.an) & mdEDI_Function.EDI_Create_Field(Content_Disposition, Len(Content_Disposition), mdEDI_Function.EDI_Type.an) & Me.EDI_Create_Field_Delimiter() & mdEDI_Function.EDI_Create_Field(strPKCS7_Base64, Len(strPKCS7_Base64), mdEDI_Function.EDI_Type.an) & mdEDI_Function.EDI_Create_Field("--" & Boundary_Split & "--", Len(Boundary_Split) + 4, mdEDI_Function.EDI_Type.an) & Me.EDI_Create_Field_Delimiter()
+        createMultiPart_PKCS7 = mdEDI_Function.EDI_Create_Field("--" & Boundary_Split, Len(Boundary_Split) + 2, mdEDI_Function.EDI_Type.an) & mdEDI_Function.EDI_Create_Field(ContentType, Len(ContentType), mdEDI_Function.EDI_Type.an) & mdEDI_Function.EDI_Create_Field(ContentTransferEncoding, Len(ContentTransferEncoding), mdEDI_Function.EDI_Type.an) & mdEDI_Function.EDI_Create_Field(Content_Disposition, Len(Content_Disposition), mdEDI_Function.EDI_Type.an) & Me.EDI_Create_Field_Delimiter() & mdEDI_Function.EDI_Create_Field(strPKCS7_Base64, Len(strPKCS7_Base64), mdEDI_Function.EDI_Type.an) & mdEDI_Function.EDI_Create_Field("--" & Boundary_Split & "--", Len(Boundary_Split) + 4, mdEDI_Function.EDI_Type.an) & Me.EDI_Create_Field_Delimiter()
     End Function
     Public Function EDI_Create_Field_Delimiter() As Object
         Return vbCrLf
@@ -128,7 +124,7 @@ Public Class clsSign
         certificate = GetCertificate(frm.Handle, descCert, msgCert)
         ' The certificate is looked up again in CurrentUser\My by serial number. The picker also
         ' lists the TrustedPeople and AddressBook stores. A cancelled picker leaves Nothing.
-        If certificate IsNot Nothing Then certificate = mdSignPKCS7.FindCertificate(System.Security.Cryptography.X509Certificates.StoreLocation.CurrentUser, System.Security.Cryptography.X509Certificates.StoreName.My, System.Security.Cryptography.X509Certificates.X509FindType.FindBySerialNumber, certificate.SerialNumber)
+        If certificate IsNot Nothing Then certificate = mdSignPKCS7.FindCertificate(StoreLocation.CurrentUser, StoreName.My, X509FindType.FindBySerialNumber, certificate.SerialNumber)
         frm.Close()
 
         '-- Hàm check nếu không lấy được rsaCsp thì vào catch để xử lý
@@ -139,7 +135,7 @@ Public Class clsSign
             If rsaCSP Is Nothing Then Throw New CryptographicException()
             boCheckGetCert = True
         Catch
-            mdSignPKCS7.myApp.MsgBox("Thiết bị chưa được kết nối với máy tính!", 0, 0)
+            mdSignPKCS7.myApp.MsgBox("Thiết bị chưa được kết nối với máy tính!", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1)
         End Try
         '-- Xử lý nếu đã lấy được certificate
         If boCheckGetCert = True Then
@@ -152,7 +148,7 @@ Public Class clsSign
                 boCheckRSA = True
 
             Catch ex As Exception
-                mdSignPKCS7.myApp.MsgBox(ex.Message, 0, 0)
+                mdSignPKCS7.myApp.MsgBox(ex.Message, MessageBoxButtons.OK, MessageBoxDefaultButton.Button1)
                 boCheckRSA = False
             End Try
         End If
@@ -167,9 +163,8 @@ Public Class clsSign
     ''' Merges three CurrentUser stores into one picker. Returns Nothing when the user selects
     ''' nothing.
     ''' </summary>
-    Public Shared Function GetCertificate(ByVal parentFormHandler As IntPtr, ByVal tittle__1 As String, ByVal message As String) As X509Certificate2
-        Tittle = tittle__1
-        Dim sb As New StringBuilder(256)
+    Public Shared Function GetCertificate(ByVal parentFormHandler As IntPtr, ByVal title As String, ByVal message As String) As X509Certificate2
+        Tittle = title
         timer = New Timer()
         ' The timer is started before SelectFromCollection blocks, so its ticks arrive while the
         ' modal picker is open.
@@ -190,7 +185,7 @@ Public Class clsSign
         Dim certificate As X509Certificate2 = Nothing
         ' SingleSelection allows at most one certificate to be picked. Count is 0 when the dialog
         ' is cancelled.
-        Dim collection As X509Certificate2Collection = X509Certificate2UI.SelectFromCollection(storeCollection, tittle__1, message, X509SelectionFlag.SingleSelection, parentFormHandler)
+        Dim collection As X509Certificate2Collection = X509Certificate2UI.SelectFromCollection(storeCollection, title, message, X509SelectionFlag.SingleSelection, parentFormHandler)
         If collection.Count > 0 Then
             Dim iEnum As X509Certificate2Enumerator = collection.GetEnumerator
             iEnum.MoveNext()

@@ -62,11 +62,9 @@ Module mdEDI_Function
     End Function
 
     Public Function format_EDI_Number(ByVal myValue As String) As String
-        Dim NewFormat As String
         ' A value whose dot is its first character is returned unchanged.
         If myValue.IndexOf(".") >= 1 Then
-            NewFormat = format_EDI_Number2(myValue)
-            Return NewFormat
+            Return format_EDI_Number2(myValue)
         Else
             Return myValue
         End If
@@ -76,25 +74,25 @@ Module mdEDI_Function
     ''' "3".
     ''' </summary>
     Public Function format_EDI_Number2(ByVal value As String)
-        Dim la_char As String
+        Dim lastChar As String
         Dim value_new As String
-        Dim reberse As Boolean = False
+        Dim isDone As Boolean = False
         value_new = value
         If value_new.IndexOf(".") >= 1 Then
             ' Stops at the first non-zero character. The dot at index 1 or later ends the loop at
             ' the latest.
-            While reberse = False
-                la_char = Microsoft.VisualBasic.Right(value_new, 1)
-                If la_char = "0" Then
-                    value_new = Microsoft.VisualBasic.Left(value_new, Microsoft.VisualBasic.Len(value_new) - Microsoft.VisualBasic.Len(la_char))
-                    reberse = False
+            While isDone = False
+                lastChar = Microsoft.VisualBasic.Right(value_new, 1)
+                If lastChar = "0" Then
+                    value_new = Microsoft.VisualBasic.Left(value_new, Microsoft.VisualBasic.Len(value_new) - Microsoft.VisualBasic.Len(lastChar))
+                    isDone = False
                 Else
-                    reberse = True
+                    isDone = True
                 End If
             End While
-            la_char = Microsoft.VisualBasic.Right(value_new, 1)
-            If la_char = "." Then
-                value_new = Microsoft.VisualBasic.Left(value_new, Microsoft.VisualBasic.Len(value_new) - Microsoft.VisualBasic.Len(la_char))
+            lastChar = Microsoft.VisualBasic.Right(value_new, 1)
+            If lastChar = "." Then
+                value_new = Microsoft.VisualBasic.Left(value_new, Microsoft.VisualBasic.Len(value_new) - Microsoft.VisualBasic.Len(lastChar))
             End If
         End If
         Return value_new
