@@ -15,7 +15,7 @@ namespace EVTARO.CongKyService
     [ServiceBehavior(IncludeExceptionDetailInFaults = true)]
     public class CKSService : ICKSService
     {
-        private ClientConnect curentClient;
+        private ClientConnect currentClient;
         private string path_File = null;
         private string mssLoi = "Ký không thành công";
         SignDocument signOffice2003;
@@ -40,7 +40,7 @@ namespace EVTARO.CongKyService
 
         public void SetCurrentClient(ClientConnect client)
         {
-            curentClient = client;
+            currentClient = client;
         }
 
         public Patient GetPatient(int index)
@@ -119,7 +119,7 @@ namespace EVTARO.CongKyService
 
         }
 
-        public X509Certificate2 GetCertFormHashTable(string mst)
+        public X509Certificate2 GetCertFromHashTable(string mst)
         {
             foreach (DictionaryEntry de in Common.listCer)
             {
@@ -143,8 +143,7 @@ namespace EVTARO.CongKyService
                     document.LoadXml(EInvoiceXmlData);
 
                     mst = document["inv:invoice"]["inv:invoiceData"]["inv:sellerTaxCode"].InnerXml;
-                    X509Certificate2 cerNb = null;
-                    cerNb =  GetCertFormHashTable(mst);
+                    X509Certificate2 cerNb = GetCertFromHashTable(mst);
                     if (cerNb !=null)
                     {
                         EInvoiceXmlData = SignHelper.Sign(document, cerNb, "data");
@@ -235,8 +234,8 @@ namespace EVTARO.CongKyService
         }
         private void ShowMessage(object data)
         {
-            if (curentClient != null)
-                Common.objText.Text += Environment.NewLine + string.Format("{0:d/M/yyyy HH:mm:ss}", DateTime.Now) + " Xử lý dữ liệu [" + curentClient.NameClient + "] ";
+            if (currentClient != null)
+                Common.objText.Text += Environment.NewLine + string.Format("{0:d/M/yyyy HH:mm:ss}", DateTime.Now) + " Xử lý dữ liệu [" + currentClient.NameClient + "] ";
         }
 
 
@@ -258,7 +257,6 @@ namespace EVTARO.CongKyService
                     gzip.Write(buffer, 0, buffer.Length);
                 }
                 stream.Position = 0;
-                MemoryStream compressedStream = new MemoryStream();
                 byte[] compressedData = new byte[stream.Length];
                 stream.Read(compressedData, 0, compressedData.Length);
                 byte[] includeLengthData = new byte[compressedData.Length + 4];
