@@ -14,7 +14,7 @@ Imports Microsoft.Win32
 Imports System.Security.AccessControl
 
 Public Class clsMyAppParent
-    Public Declare Function InternetGetConnectedState Lib "wininet.dll" (ByRef lpdwFlags As Long, ByVal dwReserved As Long) As Long
+    Public Declare Function InternetGetConnectedState Lib "wininet.dll" (ByRef lpdwFlags As Integer, ByVal dwReserved As Integer) As Integer
     '..:: DAT CAC BIEN CO KHAI BAO BIEN KET NOI DB ::...
     Public Enum TypeExecuteSQL
         ExecuteScalar = 1
